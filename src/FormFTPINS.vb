@@ -1,0 +1,50 @@
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Runtime
+
+Imports System
+Imports System.IO
+Imports System.Net
+
+Public Class FormFTPINS
+
+    ''' <summary>
+    ''' Starts the upload of ARQDAT on a worker thread and returns at once. The file lands as ARQFTP
+    ''' in the server root folder.
+    ''' </summary>
+    Private Sub FormFTPINS_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+
+
+        BackgroundWorker.RunWorkerAsync()
+
+
+        System.Windows.Forms.Application.Exit()
+
+    End Sub
+
+
+    Private Sub BackgroundWorkerDoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker.DoWork
+
+        Try
+            Dim WebRequest As FtpWebRequest = CType(WebRequest.Create("ftp://ftp.cadserver.example/cadserver.example/" & ARQFTP), FtpWebRequest) '..<- nome do arquivo no servidor
+            WebRequest.Credentials = New NetworkCredential("FTP_USER_PLACEHOLDER", "FTP_PASSWORD_PLACEHOLDER") 'ftpLogin & ftpsenha
+            WebRequest.Method = WebRequestMethods.Ftp.UploadFile
+            Dim stream() As Byte
+
+            stream = File.ReadAllBytes(ARQDAT)
+
+            Dim WriteRequestStream As IO.Stream
+            WriteRequestStream = WebRequest.GetRequestStream()
+            ' The whole file is held in memory and sent in one write. Closing the request stream
+            ' ends the transfer.
+            WriteRequestStream.Write(stream, 0, stream.Length)
+            WriteRequestStream.Close()
+            WriteRequestStream.Dispose()
+
+        Catch
+
+        End Try
+    End Sub
+
+End Class
