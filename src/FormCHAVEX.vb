@@ -40,7 +40,7 @@ Public Class FormCHAVEX
         MSG_INS = ""
 
         Dim APPKey As Microsoft.Win32.RegistryKey
-        APPKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\VALNERO")
+        APPKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VALNERO")
 
 
         XCON1 = APPKey.GetValue("XMSG", "")

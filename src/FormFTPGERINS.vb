@@ -18,7 +18,7 @@ Public Class FormFTPGERINS
 
         ' 1) DEVE RETORNAR TODAS AS INSTALACOES
 
-        Dim ftpPath As String = "ftp://ftp.cadserver.example/cadserver.example/DADOSINS/" & XNSERIE & "*.*"
+        Dim ftpPath As String = XFTPROOT & "DADOSINS/" & XNSERIE & "*.*"
 
         Dim staticList As New List(Of String)
 
@@ -89,7 +89,7 @@ Public Class FormFTPGERINS
         ' Reverses the list formatting, so "123 > PC01 > ANA" becomes "123_PC01_ANA.TXT". This
         ' round-trips only when no name part itself contains "_" or " > ".
         Dim xNSERIEARQ As String = ITEMSEL.Replace(" > ", "_") & ".TXT"
-        Dim xFSERV As String = "ftp://ftp.cadserver.example/cadserver.example/DADOSINS/" & xNSERIEARQ
+        Dim xFSERV As String = XFTPROOT & "DADOSINS/" & xNSERIEARQ
 
         Dim RESULT As DialogResult = MessageBox.Show("CONFIRMA A EXCLUSÃO DE: " & vbCrLf & vbCrLf & ITEMSEL, ITEMSEL, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If (RESULT = DialogResult.Yes) Then

@@ -26,7 +26,7 @@ Public Class FormFTPINSVIR
     Private Sub BackgroundWorkerDoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker.DoWork
 
         Try
-            Dim WebRequest As FtpWebRequest = CType(WebRequest.Create("ftp://ftp.cadserver.example/cadserver.example/" & ARQFTP), FtpWebRequest) '..<- nome do arquivo no servidor
+            Dim WebRequest As FtpWebRequest = CType(WebRequest.Create(XFTPROOT & ARQFTP), FtpWebRequest) '..<- nome do arquivo no servidor
             WebRequest.Credentials = New NetworkCredential("FTP_USER_PLACEHOLDER", "FTP_PASSWORD_PLACEHOLDER") 'ftpLogin & ftpsenha
             WebRequest.Method = WebRequestMethods.Ftp.UploadFile
             Dim stream() As Byte

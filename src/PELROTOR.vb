@@ -210,7 +210,7 @@ Public Class PELROTOR
         On Error Resume Next
         ' The Elevation API reads locations as latitude,longitude, so the first LISP argument goes
         ' in the latitude slot.
-        URLXML = "https://maps.googleapis.com/maps/api/elevation/xml?locations=" & XLONG & "," & XLAT & "&key=" & XJSON
+        URLXML = XALTURL & "?locations=" & XLONG & "," & XLAT & "&key=" & XJSON
         XMLANALISE = New MXMLParser
         For Each le As MXMLParser.Xmlnode In XMLANALISE.Readhttps(URLXML)
             If le.GetName = "status" Then
@@ -349,7 +349,7 @@ Public Class PELROTOR
         Dim USER_NAME As String
         Dim TEMP_NAME As String
 
-        Dim FTPGER As FormFTPTXT
+        Dim FTPGER As FormFTPINS
         Dim RESBUF As ResultBuffer
 
         DTHORAX = DateTime.Now.ToString("yy-MM-dd HH:mm:ss")
@@ -376,7 +376,7 @@ Public Class PELROTOR
             con.Close()
         End If
 
-        FTPGER = New FormFTPTXT
+        FTPGER = New FormFTPINS
         Application.ShowModelessDialog(FTPGER)
         FTPGER.Close()
 
