@@ -4,7 +4,7 @@
 # and XALT (HKCU\Software\VALNERO) point at them.
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build src/PELROTOR.vbproj -nologo -v q -clp:ErrorsOnly >&2
+dotnet build src/PELROTOR.vbproj -nologo -v q "-clp:ErrorsOnly;NoSummary" >&2
 export COMPUTERNAME=${COMPUTERNAME:-$(hostname | tr a-z A-Z)} USERNAME=${USERNAME:-$(id -un)}
 export TEMP=${TEMP:-${TMPDIR:-/tmp}} MONO_IOMAP=all
 run=$(mktemp -d)

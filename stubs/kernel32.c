@@ -29,7 +29,7 @@ int GetVolumeInformationA(const char *root, char *volumeName, unsigned volumeNam
                           char *fileSystemName, unsigned fileSystemNameSize) {
     char path[4096], serial[256], label[256];
     if (!volume(root, path, serial, label)) return 0;
-    *serialNumber = (unsigned)strtoul(serial, NULL, 16);
+    if (serialNumber != NULL) *serialNumber = (unsigned)strtoul(serial, NULL, 16);
     return 1;
 }
 

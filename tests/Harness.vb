@@ -30,7 +30,8 @@ Public Class Harness
 
     ''' <summary>
     ''' Runs a command line. Each message box it shows is recorded in Boxes and answered with the
-    ''' next of answers (OK past them); each other window is handed to window once no box is open.
+    ''' next of answers (OK past them); each other window, once no box is open, is handed to window,
+    ''' or closed as a person would.
     ''' </summary>
     Public Shared Function Run(line As String, Optional answers As DialogResult() = Nothing, Optional window As Action(Of Form) = Nothing) As String
         Dim seen As New HashSet(Of Form)
@@ -45,10 +46,10 @@ Public Class Harness
                         Boxes.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
                         box.DialogResult = If(answers IsNot Nothing AndAlso Boxes.Count <= answers.Length, answers(Boxes.Count - 1), DialogResult.OK)
                     Next
-                    If open.Count > 0 OrElse window Is Nothing Then Return
+                    If open.Count > 0 Then Return
                     For Each other As Form In forms
                         seen.Add(other)
-                        window(other)
+                        If window Is Nothing Then other.Close() Else window(other)
                     Next
                 End Sub
             clock.Start()
