@@ -49,7 +49,8 @@ Public Class Harness
                     If open.Count > 0 Then Return
                     For Each other As Form In forms
                         seen.Add(other)
-                        If window Is Nothing Then other.Close() Else window(other)
+                        ' Posted, so that the boxes it opens find this timer free to tick.
+                        If window Is Nothing Then other.Close() Else other.BeginInvoke(window, other)
                     Next
                 End Sub
             clock.Start()

@@ -75,7 +75,11 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return form.ShowDialog()
         End Function
         Public Shared Sub ShowModelessDialog(form As Form)
-            form.Show()
+            Try
+                form.Show()
+            Catch ex As ObjectDisposedException When form.IsDisposed
+                ' Mono's Show reaches for the handle of a minimized form that its own Load closed.
+            End Try
         End Sub
     End Class
 End Namespace
