@@ -405,6 +405,26 @@ Public Class PELROTOR
 
         Return PELROTORGERINS
     End Function
+    <LispFunction("PELROTORDTH000")> _
+    Public Function PELROTORDTH000(ByVal rbfArgs As ResultBuffer) As ResultBuffer
+
+        Dim args As Array = rbfArgs.AsArray()
+        Dim tvRetCod As TypedValue = CType(args.GetValue(0), TypedValue)
+
+        Dim FORMDTH As FormDTH000
+        Dim RESBUF As ResultBuffer
+
+        ' DDNT is the day count that FormDTH000 shows one message for.
+        DDNT = CType(tvRetCod.Value, String)
+        FORMDTH = New FormDTH000
+        Application.ShowModalDialog(FORMDTH)
+        FORMDTH.Close()
+
+        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), "OKX")})
+        PELROTORDTH000 = RESBUF
+
+        Return PELROTORDTH000
+    End Function
 
 
 
