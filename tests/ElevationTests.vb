@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>IMPALTGH against stubs/elevation.py, and the evaluation-expired notice.</summary>
 Public Class ElevationTests
     Private Server As Process
@@ -7,8 +5,9 @@ Public Class ElevationTests
 
     <OneTimeSetUp>
     Public Sub StartServer()
-        Server = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(Harness.Root, "stubs", "elevation.py") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Service = "http://127.0.0.1:" & Server.StandardOutput.ReadLine() & "/elevation/xml"
+        Dim port As String = Nothing
+        Server = Harness.Serve("python3", "elevation.py", "", port)
+        Service = "http://127.0.0.1:" & port & "/elevation/xml"
         XALT = Harness.Setting("XALT", Service)
     End Sub
 

@@ -12,8 +12,9 @@ Public Class FtpTests
         For Each folder As String In {"DADOSINS", "DADOSINS000", "DADOSINSVIR", "DADOSTXT"}
             Directory.CreateDirectory(Path.Combine(Served, folder))
         Next
-        Server = Process.Start(New ProcessStartInfo("/usr/bin/python3", """" & Path.Combine(Harness.Root, "stubs", "ftpd.py") & """ """ & Served & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        ServerRoot = "ftp://127.0.0.1:" & Server.StandardOutput.ReadLine() & "/"
+        Dim port As String = Nothing
+        Server = Harness.Serve("/usr/bin/python3", "ftpd.py", """" & Served & """", port)
+        ServerRoot = "ftp://127.0.0.1:" & port & "/"
         XFTP = Harness.Setting("XFTP", ServerRoot)
     End Sub
 

@@ -58,6 +58,13 @@ Public Class Harness
         End Using
     End Function
 
+    ''' <summary>Starts a stand-in server of stubs/ on 127.0.0.1; returns it, and its port through port.</summary>
+    Public Shared Function Serve(python As String, script As String, arguments As String, ByRef port As String) As Process
+        Dim server As Process = Process.Start(New ProcessStartInfo(python, """" & Path.Combine(Root, "stubs", script) & """ " & arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        port = server.StandardOutput.ReadLine()
+        Return server
+    End Function
+
     ''' <summary>Sets a value of HKCU\Software\VALNERO, or deletes it for Nothing; returns the value it had.</summary>
     Public Shared Function Setting(name As String, value As String) As String
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VALNERO")
