@@ -79,7 +79,8 @@ Public Class FormFTPGERINS
                 line = ftpStream.ReadLine()
             End While
 
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(XNSERIE & vbCrLf & vbCrLf & "NÃO FOI LISTADO" & vbCrLf & vbCrLf & ex.Message)
         End Try
 
     End Sub

@@ -34,16 +34,14 @@ Public Class FormFTPINS
 
             stream = File.ReadAllBytes(ARQDAT)
 
-            Dim WriteRequestStream As IO.Stream
-            WriteRequestStream = WebRequest.GetRequestStream()
-            ' The whole file is held in memory and sent in one write. Closing the request stream
-            ' ends the transfer.
-            WriteRequestStream.Write(stream, 0, stream.Length)
-            WriteRequestStream.Close()
-            WriteRequestStream.Dispose()
+            Using WriteRequestStream As IO.Stream = WebRequest.GetRequestStream()
+                ' The whole file is held in memory and sent in one write. Closing the request stream
+                ' ends the transfer.
+                WriteRequestStream.Write(stream, 0, stream.Length)
+            End Using
 
-        Catch
-
+        Catch ex As Exception
+            MessageBox.Show(ARQFTP & vbCrLf & vbCrLf & "NÃO FOI ENVIADO" & vbCrLf & vbCrLf & ex.Message)
         End Try
     End Sub
 

@@ -35,14 +35,12 @@ Public Class FormFTPINSVIR
             ' existing file there is overwritten.
             stream = File.ReadAllBytes(ARQDAT)
 
-            Dim WriteRequestStream As IO.Stream
-            WriteRequestStream = WebRequest.GetRequestStream()
-            WriteRequestStream.Write(stream, 0, stream.Length)
-            WriteRequestStream.Close()
-            WriteRequestStream.Dispose()
+            Using WriteRequestStream As IO.Stream = WebRequest.GetRequestStream()
+                WriteRequestStream.Write(stream, 0, stream.Length)
+            End Using
 
-        Catch
-
+        Catch ex As Exception
+            MessageBox.Show(ARQFTP & vbCrLf & vbCrLf & "NÃO FOI ENVIADO" & vbCrLf & vbCrLf & ex.Message)
         End Try
     End Sub
 

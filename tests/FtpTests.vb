@@ -34,6 +34,16 @@ Public Class FtpTests
         FileAssert.AreEqual(local, remote)
     End Sub
 
+    ''' <summary>Runs line with the FTP root on a port where no server listens.</summary>
+    Private Sub RunWithoutServer(line As String)
+        Harness.Setting("XFTP", "ftp://127.0.0.1:1/")
+        Try
+            Harness.Run(line)
+        Finally
+            Harness.Setting("XFTP", ServerRoot)
+        End Try
+    End Sub
+
     <Test>
     Public Sub PELROTORINS_UploadsTheIpgToTheFolderOfTheKey()
         Dim ipg As String = Path.Combine(Harness.Temp, "$$$V5.IPG")
@@ -43,6 +53,8 @@ Public Class FtpTests
         File.WriteAllText(ipg, "ipg 2")
         Harness.Run("(PELROTORINS ""V5"" ""V5A100123"")")
         AssertUploaded(ipg, "DADOSINS/V5A100123_PC01_ANA.TXT")
+        Harness.Run("(PELROTORINS ""V7"" ""V7A100123"")", shown:=1)
+        StringAssert.Contains("NÃO FOI ENVIADO", Harness.Boxes.Single())
     End Sub
 
     <Test>
@@ -51,6 +63,8 @@ Public Class FtpTests
         File.WriteAllText(vir, "vir")
         Assert.AreEqual("""OKX""", Harness.Run("(PELROTORINSVIR ""V5"" ""V5A100123"")"))
         AssertUploaded(vir, "DADOSINSVIR/V5A100123_PC01_ANA.TXT")
+        Harness.Run("(PELROTORINSVIR ""V7"" ""V7A100123"")", shown:=1)
+        StringAssert.Contains("NÃO FOI ENVIADO", Harness.Boxes.Single())
     End Sub
 
     <Test>
@@ -72,12 +86,7 @@ Public Class FtpTests
         Assert.AreEqual("""OK""", Harness.Run("(PELROTORLISTAINS ""V5A200123"")"))
         Dim list As String = Path.Combine(Harness.Temp, "$$$V5A200123")
         CollectionAssert.AreEqual({"V5A200123_PC01_ANA.TXT", "V5A200123_PC02_BIA.TXT"}, File.ReadAllLines(list))
-        Harness.Setting("XFTP", "ftp://127.0.0.1:1/")
-        Try
-            Harness.Run("(PELROTORLISTAINS ""V5A200123"")")
-        Finally
-            Harness.Setting("XFTP", ServerRoot)
-        End Try
+        RunWithoutServer("(PELROTORLISTAINS ""V5A200123"")")
         Assert.IsEmpty(File.ReadAllText(list))
     End Sub
 
@@ -113,5 +122,7 @@ Public Class FtpTests
         Assert.IsFalse(File.Exists(other))
         StringAssert.Contains("FOI MANTIDO", Harness.Boxes(1))
         StringAssert.Contains("EXCLUIDO COM SUCESSO", Harness.Boxes(3))
+        RunWithoutServer("(PELROTORGERINS ""V5A300123"")")
+        StringAssert.Contains("NÃO FOI LISTADO", Harness.Boxes.Single())
     End Sub
 End Class

@@ -31,9 +31,10 @@ Public Class Harness
     ''' <summary>
     ''' Runs a command line. Each message box it shows is recorded in Boxes and answered with the
     ''' next of answers (OK past them); each other window, once no box is open, is handed to window,
-    ''' or closed as a person would.
+    ''' or closed as a person would. Then waits up to 10 s for shown boxes, since those of a worker
+    ''' thread come late.
     ''' </summary>
-    Public Shared Function Run(line As String, Optional answers As DialogResult() = Nothing, Optional window As Action(Of Form) = Nothing) As String
+    Public Shared Function Run(line As String, Optional answers As DialogResult() = Nothing, Optional window As Action(Of Form) = Nothing, Optional shown As Integer = 0) As String
         Dim seen As New HashSet(Of Form)
         Boxes.Clear()
         Using clock As New Timer With {.Interval = 100}
@@ -54,7 +55,12 @@ Public Class Harness
                     Next
                 End Sub
             clock.Start()
-            Return Acad.Run(line)
+            Run = Acad.Run(line)
+            Dim until As Date = Now.AddSeconds(10)
+            While Boxes.Count < shown AndAlso Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            End While
         End Using
     End Function
 
