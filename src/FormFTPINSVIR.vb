@@ -26,17 +26,17 @@ Public Class FormFTPINSVIR
     Private Sub BackgroundWorkerDoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker.DoWork
 
         Try
-            Dim WebRequest As FtpWebRequest = CType(WebRequest.Create(XFTPROOT & ARQFTP), FtpWebRequest) '..<- nome do arquivo no servidor
-            WebRequest.Credentials = New NetworkCredential("FTP_USER_PLACEHOLDER", "FTP_PASSWORD_PLACEHOLDER") 'ftpLogin & ftpsenha
-            WebRequest.Method = WebRequestMethods.Ftp.UploadFile
-            Dim stream() As Byte
+            Dim request As FtpWebRequest = CType(WebRequest.Create(XFTPROOT & ARQFTP), FtpWebRequest) '..<- nome do arquivo no servidor
+            request.Credentials = New NetworkCredential(XftpUser, XftpPassword)
+            request.Method = WebRequestMethods.Ftp.UploadFile
+            Dim fileBytes() As Byte
 
             ' ARQDAT is read whole into memory. ARQFTP names the target in the server root, so an
             ' existing file there is overwritten.
-            stream = File.ReadAllBytes(ARQDAT)
+            fileBytes = File.ReadAllBytes(ARQDAT)
 
-            Using WriteRequestStream As IO.Stream = WebRequest.GetRequestStream()
-                WriteRequestStream.Write(stream, 0, stream.Length)
+            Using WriteRequestStream As IO.Stream = request.GetRequestStream()
+                WriteRequestStream.Write(fileBytes, 0, fileBytes.Length)
             End Using
 
         Catch ex As Exception
