@@ -12,15 +12,11 @@ Imports Autodesk.AutoCAD.Runtime
 ''' </summary>
 Public Class FormFTPGERINS
     Private ITEMSEL As String = ""
-    Private XNSERIEY As String
+    Private ITEMOWN As String
 
     Private Sub FormFTPGERINS_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
-        ' 1) DEVE RETORNAR TODAS AS INSTALACOES
-
         Dim ftpPath As String = XFTPROOT & "DADOSINS/" & XNSERIE & "*.*"
-
-        Dim staticList As New List(Of String)
 
         Dim ftpClient As FtpWebRequest = Nothing
         Dim ftpClientResponse As FtpWebResponse = Nothing
@@ -28,14 +24,14 @@ Public Class FormFTPGERINS
 
         Dim line As String = ""
 
-        Dim xIS1 As String = System.Environment.GetEnvironmentVariable("COMPUTERNAME").ToUpper
-        Dim xUS1 As String = System.Environment.GetEnvironmentVariable("USERNAME").ToUpper
+        Dim COMPUTER_NAME As String = System.Environment.GetEnvironmentVariable("COMPUTERNAME").ToUpper
+        Dim USER_NAME As String = System.Environment.GetEnvironmentVariable("USERNAME").ToUpper
 
         ' Built as "serie > COMPUTER > USER", the same shape list rows take after the underscore
         ' replacement, so SelectedIndexChanged can spot this machine's own row.
-        XNSERIEY = XNSERIE & " > " & xIS1 & " > " & xUS1
+        ITEMOWN = XNSERIE & " > " & COMPUTER_NAME & " > " & USER_NAME
 
-        LBLNSE.Text = XNSERIEY
+        LBLNSE.Text = ITEMOWN
 
         ' ITEMSEL is still empty on load, so the remove button starts disabled until a row is
         ' picked.
@@ -67,12 +63,12 @@ Public Class FormFTPGERINS
 
                     ' Only the upper-case ".TXT" is stripped. For example, "123_PC01_ANA.TXT"
                     ' becomes "123 > PC01 > ANA".
-                    Dim xNSREY As String = line.Replace(".TXT", "")
+                    Dim xNAME As String = line.Replace(".TXT", "")
 
-                    Dim xNSERIEX As String = xNSREY.Replace("_", " > ")
+                    Dim xITEM As String = xNAME.Replace("_", " > ")
 
 
-                    LSTLISTAINS.Items.Add(xNSERIEX)
+                    LSTLISTAINS.Items.Add(xITEM)
 
                 End If
 
@@ -123,7 +119,7 @@ Public Class FormFTPGERINS
             ' SelectedItem is Nothing when the selection is cleared; ToString then throws, and
             ' ITEMSEL keeps its previous value.
             ITEMSEL = LSTLISTAINS.SelectedItem.ToString
-            If ITEMSEL = XNSERIEY Then
+            If ITEMSEL = ITEMOWN Then
                 BTREMOVE.Enabled = False
             Else
                 BTREMOVE.Enabled = True
