@@ -2,7 +2,7 @@
 ''' State that PELROTOR and its forms share, and the settings read from HKCU\Software\VALNERO.
 ''' </summary>
 Public Module MODGLOBAL
-    Public ARQIPG, ARQDAT, ARQTXT, ARQFTP, ARQLOG, ARQXXX, XNSERIE, RETCOD, DDNT As String
+    Public ARQDAT, ARQTXT, ARQFTP, ARQLOG, ARQXXX, XNSERIE, DDNT As String
 
     Public XftpUser As String = "FTP_USER_PLACEHOLDER"
     Public XftpPassword As String = "FTP_PASSWORD_PLACEHOLDER"

@@ -144,7 +144,6 @@ Public Class PELROTOR
         Dim args As Array = rbfArgs.AsArray()
         Dim tvRetCod As TypedValue = CType(args.GetValue(0), TypedValue)
         Dim RETCOD As String
-        Dim RESBUF As ResultBuffer
         Dim LINKURI As Uri = Nothing
         RETCOD = CType(tvRetCod.Value, String)
 
@@ -155,10 +154,7 @@ Public Class PELROTOR
             Process.Start(LINKURI.AbsoluteUri)
         End If
 
-        RESBUF = New ResultBuffer(New TypedValue(CInt(CStr(5005)), RETCOD))
-        ABRE_URL = RESBUF
-
-        Return ABRE_URL
+        Return New ResultBuffer(New TypedValue(5005, RETCOD))
 
     End Function
     <LispFunction("VALNERO_LABEL_PENDRIVE")> _
@@ -193,28 +189,27 @@ Public Class PELROTOR
         Dim tvRetCod2 As TypedValue = CType(args.GetValue(1), TypedValue)
         Dim XLAT As String
         Dim tvRetCod3 As TypedValue = CType(args.GetValue(2), TypedValue)
-        Dim XJSON As String
+        Dim XKEY As String
         Dim URLXML As String
         Dim ALT As String
-        Dim ALTER As String
+        Dim STATUS As String
         Dim XMLANALISE As MXMLParser
-        Dim RESBUF As ResultBuffer
         XLONG = CType(tvRetCod1.Value, String)
         XLAT = CType(tvRetCod2.Value, String)
-        XJSON = CType(tvRetCod3.Value, String)
+        XKEY = CType(tvRetCod3.Value, String)
         ALT = "0"
-        ALTER = ""
+        STATUS = ""
 
         ' Network or parse errors are ignored, so the caller then gets status "" and elevation
         ' "0".
         On Error Resume Next
         ' The Elevation API reads locations as latitude,longitude, so the first LISP argument goes
         ' in the latitude slot.
-        URLXML = XALTURL & "?locations=" & XLONG & "," & XLAT & "&key=" & XJSON
+        URLXML = XALTURL & "?locations=" & XLONG & "," & XLAT & "&key=" & XKEY
         XMLANALISE = New MXMLParser
         For Each le As MXMLParser.Xmlnode In XMLANALISE.Readhttps(URLXML)
             If le.GetName = "status" Then
-                ALTER = le.GetText
+                STATUS = le.GetText
             End If
             ' If the reply holds several elevation nodes, only the last one is kept.
             If le.GetName = "elevation" Then
@@ -223,11 +218,7 @@ Public Class PELROTOR
         Next
 
 
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), ALTER), New TypedValue(CInt(CStr(5005)), ALT)})
-
-        IMPALTGH = RESBUF
-
-        Return IMPALTGH
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, STATUS), New TypedValue(5005, ALT)})
 
     End Function
     <LispFunction("PELROTORINS")> _
@@ -237,15 +228,12 @@ Public Class PELROTOR
         Dim ARQSEM As String = CType(tvRetCod.Value, String)
         Dim tvRetCodX As TypedValue = CType(args.GetValue(1), TypedValue)
         Dim ARQCHV As String = CType(tvRetCodX.Value, String)
-        Dim DTHORAX As String
         Dim COMPUTER_NAME As String
         Dim USER_NAME As String
         Dim TEMP_NAME As String
 
         Dim FTPGER As FormFTPINS
-        Dim RESBUF As ResultBuffer
 
-        DTHORAX = DateTime.Now.ToString("yy-MM-dd HH:mm:ss")
         ' GetEnvironmentVariable returns Nothing when a variable is unset, and ToUpper then
         ' throws.
         COMPUTER_NAME = System.Environment.GetEnvironmentVariable("COMPUTERNAME").ToUpper
@@ -253,8 +241,7 @@ Public Class PELROTOR
         TEMP_NAME = System.Environment.GetEnvironmentVariable("TEMP")
 
         ' With ARQSEM "V5" this gives %TEMP%\$$$V5.IPG.
-        ARQIPG = TEMP_NAME & "\" & "$$$" & ARQSEM & ".IPG"
-        ARQDAT = ARQIPG
+        ARQDAT = TEMP_NAME & "\" & "$$$" & ARQSEM & ".IPG"
         ARQTXT = ARQCHV & "_" & COMPUTER_NAME & "_" & USER_NAME & ".TXT"
 
         ' Characters 4 to 6 of the key pick the folder. A key of "V5A000123" has "000" there, so
@@ -269,10 +256,7 @@ Public Class PELROTOR
         Application.ShowModelessDialog(FTPGER)
         FTPGER.Close()
 
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), "OKX")})
-        PELROTORINS = RESBUF
-
-        Return PELROTORINS
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, "OKX")})
     End Function
     <LispFunction("PELROTORINSVIR")> _
     Public Function PELROTORINSVIR(ByVal rbfArgs As ResultBuffer) As ResultBuffer
@@ -282,15 +266,12 @@ Public Class PELROTOR
         Dim ARQSEM As String = CType(tvRetCod.Value, String)
         Dim tvRetCodX As TypedValue = CType(args.GetValue(1), TypedValue)
         Dim ARQCHV As String = CType(tvRetCodX.Value, String)
-        Dim DTHORAX As String
         Dim COMPUTER_NAME As String
         Dim USER_NAME As String
         Dim TEMP_NAME As String
 
         Dim FTPGER As FormFTPINSVIR
-        Dim RESBUF As ResultBuffer
 
-        DTHORAX = DateTime.Now.ToString("yy-MM-dd HH:mm:ss")
         COMPUTER_NAME = System.Environment.GetEnvironmentVariable("COMPUTERNAME").ToUpper
         USER_NAME = System.Environment.GetEnvironmentVariable("USERNAME").ToUpper
         TEMP_NAME = System.Environment.GetEnvironmentVariable("TEMP")
@@ -303,10 +284,7 @@ Public Class PELROTOR
         Application.ShowModelessDialog(FTPGER)
         FTPGER.Close()
 
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), "OKX")})
-        PELROTORINSVIR = RESBUF
-
-        Return PELROTORINSVIR
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, "OKX")})
     End Function
     <LispFunction("PELROTORLISTAINS")> _
     Public Function PELROTORLISTAINS(ByVal rbfArgs As ResultBuffer) As ResultBuffer
@@ -317,7 +295,6 @@ Public Class PELROTOR
         Dim TEMP_NAME As String
 
         Dim FTPGER As FormFTPLISTAINS
-        Dim RESBUF As ResultBuffer
 
         TEMP_NAME = System.Environment.GetEnvironmentVariable("TEMP")
         ' Unlike the other log paths, this one has no extension.
@@ -328,11 +305,7 @@ Public Class PELROTOR
         FTPGER.Close()
 
         ' This is the only entry point here that returns "OK" instead of "OKX".
-        RETCOD = "OK"
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), RETCOD)})
-        PELROTORLISTAINS = RESBUF
-
-        Return PELROTORLISTAINS
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, "OK")})
     End Function
     <LispFunction("PELROTORTXT")> _
     Public Function PELROTORTXT(ByVal rbfArgs As ResultBuffer) As ResultBuffer
@@ -350,7 +323,6 @@ Public Class PELROTOR
         Dim TEMP_NAME As String
 
         Dim FTPGER As FormFTPINS
-        Dim RESBUF As ResultBuffer
 
         DTHORAX = DateTime.Now.ToString("yy-MM-dd HH:mm:ss")
         COMPUTER_NAME = System.Environment.GetEnvironmentVariable("COMPUTERNAME").ToUpper
@@ -380,10 +352,7 @@ Public Class PELROTOR
         Application.ShowModelessDialog(FTPGER)
         FTPGER.Close()
 
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), "OKX")})
-        PELROTORTXT = RESBUF
-
-        Return PELROTORTXT
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, "OKX")})
     End Function
     <LispFunction("PELROTORGERINS")> _
     Public Function PELROTORGERINS(ByVal rbfArgs As ResultBuffer) As ResultBuffer
@@ -392,7 +361,6 @@ Public Class PELROTOR
         Dim tvRetCod As TypedValue = CType(args.GetValue(0), TypedValue)
 
         Dim FTPGER As FormFTPGERINS
-        Dim RESBUF As ResultBuffer
 
         XNSERIE = CType(tvRetCod.Value, String)
         FTPGER = New FormFTPGERINS
@@ -400,10 +368,7 @@ Public Class PELROTOR
         Application.ShowModalDialog(FTPGER)
         FTPGER.Close()
 
-        RESBUF = New ResultBuffer(New TypedValue() {New TypedValue(CInt(CStr(5005)), "OKX")})
-        PELROTORGERINS = RESBUF
-
-        Return PELROTORGERINS
+        Return New ResultBuffer(New TypedValue() {New TypedValue(5005, "OKX")})
     End Function
     <LispFunction("PELROTORDTH000")> _
     Public Function PELROTORDTH000(ByVal rbfArgs As ResultBuffer) As ResultBuffer
